@@ -352,7 +352,7 @@ Public Class Zalvivio
             report.lblTrNo.Text = "Transfer Memo No   : " & Print_TransactionNumber
             ' The memo date comes from the helper's current date, not from the transaction's
             ' TransferInDate.
-            report.lblTrDate.Text = "Date :" & Format(Fennoren.Web.Help.Helper.GetDateOnly(), "dd/MM/yyyy")
+            report.lblTrDate.Text = "Date :" & Format(GetDateOnly(), "dd/MM/yyyy")
             State = "55"
             report.lblStore.Text = ToStoreName
             report.lblStrAddress.Text = Trim(ToStoreAddress1 + ToStoreAddress2 + ToStoreAddress3)
