@@ -350,7 +350,7 @@ Public Class Zalvivio
             report.lblCusName.Text = ToClientName
             report.lblCusAddress.Text = Trim(FromStoreAddress1 + " " + FromStoreAddress2 + " " + FromStoreAddress3)
             report.lblTrNo.Text = "Transfer Memo No   : " & Print_TransactionNumber
-            ' The memo date comes from the helper's current date, not from the transaction's
+            ' The memo date comes from GetDateOnly's current date, not from the transaction's
             ' TransferInDate.
             report.lblTrDate.Text = "Date :" & Format(GetDateOnly(), "dd/MM/yyyy")
             State = "55"
