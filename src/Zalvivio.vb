@@ -355,7 +355,7 @@ Public Class Zalvivio
             report.lblTrDate.Text = "Date :" & Format(GetDateOnly(), "dd/MM/yyyy")
             State = "55"
             report.lblStore.Text = ToStoreName
-            report.lblStrAddress.Text = Trim(ToStoreAddress1 + ToStoreAddress2 + ToStoreAddress3)
+            report.lblStrAddress.Text = Trim(ToStoreAddress1 + " " + ToStoreAddress2 + " " + ToStoreAddress3)
             State = "56"
             If ToStoreTIN <> "" Then
                 report.lblDLNo.Text = Trim("TIN Number : " + ToStoreTIN)
@@ -380,6 +380,8 @@ Public Class Zalvivio
             ' "Error At: 12 ... Error : ...". Only the message is kept; the inner exception's type
             ' and stack trace are not passed on.
             Throw New ApplicationException("Error At: " + State + "       " + "Error : " + ex.Message)
+        Finally
+            If Not Con Is Nothing Then Con.Close()
         End Try
     End Function
 

@@ -36,6 +36,7 @@ Public Class ZalvivioTests
                         "Paracetamol 500 | 4.00 | B12 | 06/28 | Strip | 10 | 5.00 | 12.00 | 150.00 | Nos" & NL & "230.50" & NL, Text)
         Assert.Contains("MRPValue :260.00" & NL & "Goods received in good condition" & NL & "Signature & Seal" & NL &
                         "Remarks :" & vbCrLf & "Handle with care" & NL & "Visit again" & NL, Text)
+        Assert.Equal(ConnectionState.Closed, ConnectionOf(Zalvivio).State)
     End Sub
 
     <Fact>
@@ -65,8 +66,10 @@ Public Class ZalvivioTests
 
     <Fact>
     Public Sub NamesTheStepReachedForAnUnknownStore()
-        Dim Failure = Assert.Throws(Of ApplicationException)(Function() New Zalvivio With {.StoreCode = 9, .FromStoreCode = 2}.CreatePrint())
+        Dim Zalvivio As New Zalvivio With {.StoreCode = 9, .FromStoreCode = 2}
+        Dim Failure = Assert.Throws(Of ApplicationException)(Function() Zalvivio.CreatePrint())
         Assert.StartsWith("Error At: 2 ", Failure.Message)
+        Assert.Equal(ConnectionState.Closed, ConnectionOf(Zalvivio).State)
     End Sub
 
     <Fact>
@@ -116,6 +119,11 @@ Public Class ZalvivioTests
 
     Private Function CreateReport() As RTIPrintForZalvivio
         Return CType(New Zalvivio With {.StoreCode = 1, .FromStoreCode = 2, .TransactionSeries = "TI", .TransactionNumber = 45, .TransactionDate = TransferDate}.CreatePrint(), RTIPrintForZalvivio)
+    End Function
+
+    ' The connection CreatePrint opened, which it must close again whether it succeeds or fails.
+    Private Shared Function ConnectionOf(ByVal Zalvivio As Zalvivio) As Common.DbConnection
+        Return CType(GetType(Zalvivio).GetField("Con", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Zalvivio), Common.DbConnection)
     End Function
 
     Private Shared Sub AddStore(ByVal Code As Integer, ByVal Name As String, ByVal Address1 As String, ByVal Address2 As String, ByVal LandLine As String, ByVal DL As String)
