@@ -43,14 +43,13 @@ Public Class Zalvivio
         Dim FromStoreAddress1, FromStoreAddress2, FromStoreAddress3, FromStoreLandLine, FromStoreName, FromStoreTIN, FromStoreDL As String
         Dim FromClientName As String
         Dim xmlStr As String
-        Dim ItemFreeQty, StoreCode, FreeQtyFlag As Integer
+        Dim ItemFreeQty As Integer
         Dim PrecisionString, PrecisionQty As String
         Dim ToStoreAddressNode, FromStoreAddressNode As XmlNode
         Dim xmldocTin, xmldoc As XmlDocument
         Dim TransferInRoot As XmlNode
         Dim FromInvoicenumber As String
         Dim SR As StringReader
-        Dim xmlstr1 As String
         Dim xdoc1, xdoc1new As XDocument
         Try
             State = "1"
@@ -65,8 +64,6 @@ Public Class Zalvivio
             PrecisionQty = GetPrecision4XtraReportQty(Con, False, Print_StoreCode)
             ' Series and number are joined with no separator, e.g. "TI" and 45 give "TI45".
             FromInvoicenumber = Print_TransactionSeries & Print_TransactionNumber
-
-            StoreCode = Print_StoreCode
 
             State = "4"
             Dim KeyValue As New Hashtable
@@ -92,9 +89,7 @@ Public Class Zalvivio
             Dim xmlStrDetail As String = GetTransferInCopyDetail4Print(Con, DetailKeyValue, 0, "0.00")
 
             State = "8"
-            xmlstr1 = xmlStrDetail
-
-            xdoc1 = XDocument.Parse(xmlstr1)
+            xdoc1 = XDocument.Parse(xmlStrDetail)
             ' Sort XDocument, to do that first create a new one
             xdoc1new = New XDocument
             ' Adding a root that already has a parent makes a copy, so RemoveNodes clears only the
@@ -104,8 +99,6 @@ Public Class Zalvivio
             ' Every detail element must carry a ProductName attribute, or .Value throws here and
             ' the failure is reported as step 8.
             xdoc1new.Root.Add(From b In xdoc1.Root.Elements Order By b.Attribute("ProductName").Value)
-            xdoc1.ToString()
-            xdoc1new.ToString()
 
             State = "9"
             ' Details of Print_StoreCode fill the From* fields and ToClientName; the second lookup
@@ -317,14 +310,14 @@ Public Class Zalvivio
             report.CellUnitDesc.DataBindings.Add("Text", ds, "ProductDetail.UnitDescription")
 
             State = "44"
-            ItemFreeQty = CInt(GetOptionValue(KeyKind:=1, KeyCode:=20, KeyValue:=StoreCode, Connection:=Con))
+            ItemFreeQty = CInt(GetOptionValue(KeyKind:=1, KeyCode:=20, KeyValue:=Print_StoreCode, Connection:=Con))
 
             State = "45"
             ' Option 33 is read only when option 20 is -1. If both are -1, the column shows
             ' UnitMRP under the caption "UnitMRP".
             If ItemFreeQty = -1 Then
                 State = "46"
-                Dim MRP As Integer = CInt(GetOptionValue(KeyKind:=1, KeyCode:=33, KeyValue:=StoreCode, Connection:=Con))
+                Dim MRP As Integer = CInt(GetOptionValue(KeyKind:=1, KeyCode:=33, KeyValue:=Print_StoreCode, Connection:=Con))
                 State = "47"
                 If MRP = -1 Then
                     State = "48"
@@ -344,7 +337,6 @@ Public Class Zalvivio
             End If
 
             State = "53"
-            FreeQtyFlag = Not ItemFreeQty
             State = "54"
             report.cellTotAmount.Text = TransferInRoot.Attributes("TotalAmount").Value
             report.lblCusName.Text = ToClientName
@@ -494,8 +486,7 @@ Public Class Zalvivio
     ''' </summary>
     Public Shared Function GetDateOnly() As DateTime
         Try
-            Dim objutil = New UtilPage()
-            Return CDate(objutil.GetDateTime.Date)
+            Return New UtilPage().GetDateTime.Date
         Catch ex As Exception
             Throw ex
         End Try
@@ -507,8 +498,6 @@ Public Class Zalvivio
     ''' </summary>
     Public Function GetDateTime() As DateTime
         Dim timediff As String
-        Dim providerInfo As System.Globalization.CultureInfo = System.Globalization.CultureInfo.CreateSpecificCulture("fr-FR")
-        Dim dtfi As System.Globalization.DateTimeFormatInfo = providerInfo.DateTimeFormat
         Try
 
             ' timediff starts as Nothing, which VB treats as equal to "", so GetTimeDiff is always
