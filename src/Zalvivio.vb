@@ -46,11 +46,11 @@ Public Class Zalvivio
         Dim ItemFreeQty As Integer
         Dim PrecisionString, PrecisionQty As String
         Dim ToStoreAddressNode, FromStoreAddressNode As XmlNode
-        Dim xmldocTin, xmldoc As XmlDocument
+        Dim xmldocTin, xmlDoc As XmlDocument
         Dim TransferInRoot As XmlNode
         Dim FromInvoicenumber As String
         Dim SR As StringReader
-        Dim xdoc1, xdoc1new As XDocument
+        Dim xdocDetail, xdocSorted As XDocument
         Try
             State = "1"
             Con = GetConnection()
@@ -89,16 +89,16 @@ Public Class Zalvivio
             Dim xmlStrDetail As String = GetTransferInCopyDetail4Print(Con, DetailKeyValue, 0, "0.00")
 
             State = "8"
-            xdoc1 = XDocument.Parse(xmlStrDetail)
+            xdocDetail = XDocument.Parse(xmlStrDetail)
             ' Sort XDocument, to do that first create a new one
-            xdoc1new = New XDocument
+            xdocSorted = New XDocument
             ' Adding a root that already has a parent makes a copy, so RemoveNodes clears only the
-            ' copy and xdoc1.Root keeps the children that are re-added in order below.
-            xdoc1new.Add(xdoc1.Root)
-            xdoc1new.Root.RemoveNodes()
+            ' copy and xdocDetail.Root keeps the children that are re-added in order below.
+            xdocSorted.Add(xdocDetail.Root)
+            xdocSorted.Root.RemoveNodes()
             ' Every detail element must carry a ProductName attribute, or .Value throws here and
             ' the failure is reported as step 8.
-            xdoc1new.Root.Add(From b In xdoc1.Root.Elements Order By b.Attribute("ProductName").Value)
+            xdocSorted.Root.Add(From b In xdocDetail.Root.Elements Order By b.Attribute("ProductName").Value)
 
             State = "9"
             ' Details of Print_StoreCode fill the From* fields and ToClientName; the second lookup
@@ -289,7 +289,7 @@ Public Class Zalvivio
             ds = New DataSet("ProductDetail")
             State = "41"
             ' The sorted copy is bound, so lines print in product-name order.
-            SR = New StringReader(xdoc1new.ToString())
+            SR = New StringReader(xdocSorted.ToString())
             State = "42"
             ' ReadXml infers a table for each repeated child element name and a column for each
             ' attribute. The DataMember and bindings below only resolve if the detail elements are
