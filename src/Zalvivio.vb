@@ -103,15 +103,15 @@ Public Class Zalvivio
             State = "9"
             ' Details of Print_StoreCode fill the From* fields and ToClientName; the second lookup
             ' below, for Print_ToStoreCode, fills the To* fields and FromClientName.
-            Dim xmlStr4ToStoreDetails = Fennoren.Web.Help.Helper.GetResult4StoredProcedure("ssp_GetStoreDetails4PrintOut", CStr(Print_StoreCode))
+            Dim xmlStr4FromStoreDetails = Fennoren.Web.Help.Helper.GetResult4StoredProcedure("ssp_GetStoreDetails4PrintOut", CStr(Print_StoreCode))
             State = "10"
             ' The reply counts as data only if it contains the literal "<StoreDetails>"; any other
             ' text is thrown as the error message with the procedure name appended.
-            If xmlStr4ToStoreDetails.Contains("<StoreDetails>") Then
+            If xmlStr4FromStoreDetails.Contains("<StoreDetails>") Then
                 xmlDoc = New XmlDocument
-                xmlDoc.LoadXml(xmlStr4ToStoreDetails)
+                xmlDoc.LoadXml(xmlStr4FromStoreDetails)
             Else
-                Throw New ApplicationException(xmlStr4ToStoreDetails + "-ssp_GetStoreDetails4PrintOut")
+                Throw New ApplicationException(xmlStr4FromStoreDetails + "-ssp_GetStoreDetails4PrintOut")
             End If
 
             State = "11"
@@ -132,13 +132,13 @@ Public Class Zalvivio
             State = "13"
 
             ' The value set through FromStoreCode is passed here.
-            Dim xmlStr4FromStoreDetails = Fennoren.Web.Help.Helper.GetResult4StoredProcedure("ssp_GetStoreDetails4PrintOut", CStr(Print_ToStoreCode))
+            Dim xmlStr4ToStoreDetails = Fennoren.Web.Help.Helper.GetResult4StoredProcedure("ssp_GetStoreDetails4PrintOut", CStr(Print_ToStoreCode))
             State = "14"
-            If xmlStr4FromStoreDetails.Contains("<StoreDetails>") Then
+            If xmlStr4ToStoreDetails.Contains("<StoreDetails>") Then
                 xmlDoc = New XmlDocument
-                xmlDoc.LoadXml(xmlStr4FromStoreDetails)
+                xmlDoc.LoadXml(xmlStr4ToStoreDetails)
             Else
-                Throw New ApplicationException(xmlStr4FromStoreDetails + "-ssp_GetStoreDetails4PrintOut")
+                Throw New ApplicationException(xmlStr4ToStoreDetails + "-ssp_GetStoreDetails4PrintOut")
             End If
 
             State = "15"
