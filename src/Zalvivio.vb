@@ -336,7 +336,6 @@ Public Class Zalvivio
                 State = "52"
             End If
 
-            State = "53"
             State = "54"
             report.cellTotAmount.Text = TransferInRoot.Attributes("TotalAmount").Value
             report.lblCusName.Text = ToClientName
